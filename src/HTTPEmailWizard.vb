@@ -331,9 +331,11 @@ Public Class HTTPEmailWizard
 
             If (Asyncronous = False) Then
                 ' The serialized document, from the root element down, becomes the POST body.
-                ResponseFromURL(URL, EmailMessageDOM.InnerXml, username, password)
+                ' In parentheses it is passed by value, so the ByRef parameter does not write it back
+                ' over the document and leave the properties on detached nodes.
+                ResponseFromURL(URL, (EmailMessageDOM.InnerXml), username, password)
             Else
-                ResponseFromURLUseXmlHttp(URL, EmailMessageDOM.InnerXml, username, password)
+                ResponseFromURLUseXmlHttp(URL, (EmailMessageDOM.InnerXml), username, password)
             End If
 
 
@@ -599,10 +601,12 @@ Public Class HTTPEmailWizard
         End Select
     End Sub
 
+    ''' <summary>Makes ResponseFromURL's post in the background: Send returns at once, and StatusChange is raised when the answer comes.</summary>
     Private Sub ResponseFromURLUseXmlHttp(ByRef URL As String, Optional ByRef strBody As String = "", Optional ByRef username As String = "", Optional ByRef password As String = "", Optional ByRef RequestMethod As String = "POST")
 
         Try
-
+            Dim strURL As String = URL, strRequest As String = strBody, strUserName As String = username, strPassword As String = password, strMethod As String = RequestMethod
+            Threading.ThreadPool.QueueUserWorkItem(Sub() ResponseFromURL(strURL, strRequest, strUserName, strPassword, strMethod))
         Catch x As Exception
         End Try
     End Sub

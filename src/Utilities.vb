@@ -10,7 +10,7 @@ Module Utilities
     '-- Variables, Enums, and Structures
     Public Const CUSTOMDEBUGAPPPATHNOTSPECIFIED As Int16 = 7
 
-    Private Const HKEY_LOCAL_MACHINE As Int32 = &H80000002
+    Friend Const HKEY_LOCAL_MACHINE As Int32 = &H80000002
     Private Const REG_SZ As Short = 1 ' Unicode null-terminated string 
     Private Const REG_EXPAND_SZ As Short = 2 ' Unicode null-terminated string ' (with environment variable references) 
     Private Const REG_BINARY As Short = 3 ' Free form binary 

@@ -150,18 +150,18 @@ Public Class cLog
         strWrite = "<cl><c>Log closed at:</c><dt>" & Date.Today.ToString("yyyy-MM-dd") & "</dt><t>" & Date.Now.ToString("HH:mm:ss") & "</t></cl>"
         RemoveEndTag()
         TS.WriteLine(strWrite)
-        TS.WriteLine("</Log>")
+        TS.WriteLine("</Log:Log>")
         TS.Close()
         TS = Nothing
 
-        strFileName = strpath & "\" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & "_" & Date.Now.ToString("yyyy_MM_dd_HH_mm_ss") & "_OC.xml"
+        strFileName = mstrPath & "\" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & "_" & Date.Now.ToString("yyyy_MM_dd_HH_mm_ss") & "_OC.xml"
         TS = IO.File.AppendText(strFileName)
         RecentFileEntry()
         Dim versionInfo As Version = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version
-        TS.WriteLine("<Log app=""" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & " " & versionInfo.Major.ToString & "." & versionInfo.Minor.ToString & "." & versionInfo.Revision.ToString & """ xmlns =""http://logs.example/Schema/Programs/xmlLogger/Log/Test02/"">")
+        TS.WriteLine("<Log:Log app=""" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & " " & versionInfo.Major.ToString & "." & versionInfo.Minor.ToString & "." & versionInfo.Revision.ToString & """ xmlns:Log=""http://logs.example/Schema/Programs/xmlLogger/Log/Test02/"">")
         strWrite = "<sl><o>Log opened at:</o><dt>" & Date.Today.ToString("yyyy-MM-dd") & "</dt><t>" & Date.Now.ToString("HH:mm:ss") & "</t></sl>"
         TS.WriteLine(strWrite)
-        TS.WriteLine("</Log>")
+        TS.WriteLine("</Log:Log>")
         TS.Flush()
     End Sub
 

@@ -119,7 +119,7 @@ Public Class clsMyVB
                     Replace = Expression.Replace(Find, Replacement)
                 Else
                     Start -= 1
-                    Replace = Expression.Substring(Expression.Length - (Start - 1))
+                    Replace = Expression.Substring(0, Start)
                     Replace &= Expression.Substring(Start).Replace(Find, Replacement)
                 End If
             Else 'Count > 0
@@ -139,7 +139,7 @@ Public Class clsMyVB
                     Start -= 1
                     CountDone = 0
                     Dim arrString(1) As String
-                    arrString(0) = Expression.Substring(0, Start - 1) 'Left part
+                    arrString(0) = Expression.Substring(0, Start) 'Left part
                     arrString(1) = Expression.Substring(Start) 'Right part
                     Dim arrWords() As String = arrString(1).Split()
                     Dim arrIndex As Integer
@@ -151,7 +151,7 @@ Public Class clsMyVB
                         End If
                     Next
                     arrString(1) = String.Join(" ", arrWords)
-                    Replace = String.Join(" ", arrString)
+                    Replace = String.Join("", arrString)
                 End If
             End If
         Catch ex As Exception
@@ -213,7 +213,7 @@ Public Class clsMyVB
     ''' 90 s is 1.5 min and gives 2, while 150 s is 2.5 min and also gives 2. A parse failure
     ''' returns -1, the same value as a real difference of -1.
     ''' </summary>
-    Public Shared Function DateDiff(ByVal interval As enuDateDiffInterval, ByVal Date1, ByVal Date2) As Long
+    Public Shared Function DateDiff(ByVal interval As enuDateDiffInterval, ByVal Date1 As Object, ByVal Date2 As Object) As Long
         'Syntax: DateDiff(DateInterval interval, DateTime Date1, DateTime Date2)
         Dim lngRet As Long = -1
         Try
