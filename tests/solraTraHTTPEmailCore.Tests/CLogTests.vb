@@ -1,5 +1,11 @@
 Public Class CLogTests
+    Implements IDisposable
+
     Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "clog-" & Guid.NewGuid.ToString("N"))
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Root, True)
+    End Sub
 
     Private Function LogFiles() As String()
         Dim folder As String = Path.Combine(Root, "Log", Date.Today.ToString("yyyy"), Date.Today.ToString("MM"), Date.Today.ToString("dd"))
