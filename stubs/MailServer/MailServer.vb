@@ -62,11 +62,11 @@ Module MailServer
     ''' <summary>The component stores each text field escaped, so its text is decoded once more here.</summary>
     Private Function Field(ByVal message As XmlElement, ByVal name As String) As String
         Dim node As XmlNode = message.SelectSingleNode(name)
-        Return If(node Is Nothing, "", WebUtility.HtmlDecode(node.InnerText).Trim())
+        Return If(node Is Nothing, "", WebUtility.HtmlDecode(node.InnerText))
     End Function
 
     Private Sub AddAddresses(ByVal list As MailAddressCollection, ByVal addresses As String)
-        For Each address As String In addresses.Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+        For Each address As String In addresses.Split(";"c, ","c)
             If address.Trim() <> "" Then list.Add(New MailAddress(address.Trim()))
         Next
     End Sub
@@ -79,12 +79,12 @@ Module MailServer
         If Field(message, "From") = "" Then Throw New FormatException("The message has no From address.")
         If Field(message, "To") = "" Then Throw New FormatException("The message has no To address.")
         Using mail As New MailMessage()
-            mail.From = New MailAddress(Field(message, "From"))
+            mail.From = New MailAddress(Field(message, "From").Trim())
             AddAddresses(mail.To, Field(message, "To"))
             AddAddresses(mail.CC, Field(message, "CC"))
             AddAddresses(mail.Bcc, Field(message, "BCC"))
             mail.Subject = Field(message, "Subject")
-            mail.Body = WebUtility.HtmlDecode(If(message.SelectSingleNode("Body") Is Nothing, "", message.SelectSingleNode("Body").InnerText))
+            mail.Body = Field(message, "Body")
             mail.IsBodyHtml = message.GetAttribute("BodyFormat") = "0"
             Select Case message.GetAttribute("Importance")
                 Case "0" : mail.Priority = MailPriority.Low
