@@ -59,8 +59,8 @@ Public Class HTTPEmailWizard
 
     ''' <summary>
     ''' Number carries an enumErrorMessages value (1 to 4) for a failed check, an HTTP status
-    ''' code for a server answer, or 1 for a failure without an HTTP response. On status 200,
-    ''' Description is the server's response body.
+    ''' code for a server answer, or 1 for a failure without an HTTP response or a file that
+    ''' AttachFile cannot read. On status 200, Description is the server's response body.
     ''' </summary>
     Public Event StatusChange(ByVal Number As Integer, ByVal Description As String)
 
@@ -140,10 +140,8 @@ Public Class HTTPEmailWizard
             Return mvarBody.InnerText
         End Get
         Set(ByVal Value As String)
-            ' The stored text is the escaped form, so the getter returns it escaped: setting
-            ' "a&b" reads back as "a&amp;b". The same holds for Subject, From, CC, BCC and
-            ' ToEmail.
-            mvarBody.InnerText = ReplaceXMLKeywords(Value)
+            ' The text is stored as given: the document escapes it once when it is serialized.
+            mvarBody.InnerText = Value
         End Set
     End Property
 
@@ -153,7 +151,7 @@ Public Class HTTPEmailWizard
             Return mvarSubject.InnerText
         End Get
         Set(ByVal Value As String)
-            mvarSubject.InnerText = ReplaceXMLKeywords(Value)
+            mvarSubject.InnerText = Value
         End Set
     End Property
 
@@ -163,7 +161,7 @@ Public Class HTTPEmailWizard
             Return mvarFrom.InnerText
         End Get
         Set(ByVal Value As String)
-            mvarFrom.InnerText = ReplaceXMLKeywords(Value)
+            mvarFrom.InnerText = Value
         End Set
     End Property
 
@@ -173,7 +171,7 @@ Public Class HTTPEmailWizard
             Return mvarBCC.InnerText
         End Get
         Set(ByVal Value As String)
-            mvarBCC.InnerText = ReplaceXMLKeywords(Value)
+            mvarBCC.InnerText = Value
         End Set
     End Property
 
@@ -183,7 +181,7 @@ Public Class HTTPEmailWizard
             Return mvarCC.InnerText
         End Get
         Set(ByVal Value As String)
-            mvarCC.InnerText = ReplaceXMLKeywords(Value)
+            mvarCC.InnerText = Value
         End Set
     End Property
 
@@ -193,7 +191,7 @@ Public Class HTTPEmailWizard
             Return mvarToEmail.InnerText
         End Get
         Set(ByVal Value As String)
-            mvarToEmail.InnerText = ReplaceXMLKeywords(Value)
+            mvarToEmail.InnerText = Value
         End Set
     End Property
 
@@ -279,8 +277,8 @@ Public Class HTTPEmailWizard
             ' The whole file is read into memory and Base64 text grows by a third: every 3
             ' bytes become 4 characters, so a 300 KB file adds about 400 KB to the message.
             ' The name kept is the text after the last backslash, or the whole string if there
-            ' is none. Any exception leaves the message without this attachment and raises no
-            ' event.
+            ' is none. Any exception leaves the message without this attachment and raises
+            ' StatusChange with 1 and the reason, as a failed post does.
             FileContents = File.ReadAllBytes(strFile)
             'convert array data into base64 format and append to XML document.
             AttachText = Convert.ToBase64String(FileContents)
@@ -296,6 +294,7 @@ Public Class HTTPEmailWizard
             Me.mvarAttachments.AppendChild(AttachElem)
 
         Catch x As Exception
+            RaiseEvent StatusChange(1, x.Message)
         End Try
     End Sub
 
@@ -303,8 +302,8 @@ Public Class HTTPEmailWizard
     Public Sub Send(ByRef URL As String, Optional ByRef username As String = "", Optional ByRef password As String = "")
         Try
 
-            ' Each empty mandatory field raises its own StatusChange event. Execution still
-            ' continues to the post below, so one call can raise several events.
+            ' Each empty mandatory field raises its own StatusChange event, so one call can raise
+            ' several events, and then nothing is posted.
             If Me.mvarFrom.InnerText = "" Then
                 RaiseEvent StatusChange(enumErrorMessages.EmptyFromMail, "Property 'From' is mandatory.")
             End If
@@ -327,6 +326,7 @@ Public Class HTTPEmailWizard
             If (URL = "") Then
                 RaiseEvent StatusChange(enumErrorMessages.EmptyURL, "Please provide destination URL.")
             End If
+            If Me.mvarFrom.InnerText = "" Or Me.mvarToEmail.InnerText = "" Or Me.mvarSubject.InnerText = "" Or URL = "" Then Exit Sub
 
 
             If (Asyncronous = False) Then
@@ -556,6 +556,7 @@ Public Class HTTPEmailWizard
                         ErrStatus = CType(e.Response, HttpWebResponse).StatusCode
                         PostURL = ""
                 End Select
+                e.Response.Close()
             Else
                 ErrDescription = e.Message
                 ' Status 1 means no HTTP status was available. StatusChange also uses 1 for

@@ -22,8 +22,9 @@ Module Utilities
 
     Private Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Int32, ByVal lpSubKey As String, ByVal ulOptions As Int32, ByVal samDesired As Int32, ByRef phkResult As Int32) As Int32
     Private Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Int32) As Int32
-    Private Declare Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Int32, ByVal lpValueName As String, ByVal lpReserved As Int32, ByRef lpType As Int32, ByRef lpData As Object, ByRef lpcbData As Int32) As Int32
-    Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef dest As Object, ByRef Source As Object, ByVal numBytes As Integer)
+    Private Declare Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Int32, ByVal lpValueName As String, ByVal lpReserved As Int32, ByRef lpType As Int32, ByRef lpData As Byte, ByRef lpcbData As Int32) As Int32
+    Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal dest As String, ByRef Source As Byte, ByVal numBytes As Integer)
+    Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef dest As Integer, ByRef Source As Byte, ByVal numBytes As Integer)
 
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As Object) As Integer
     Private Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
@@ -553,7 +554,7 @@ Module Utilities
 
         intFileLen = Len(TruncateFileExtension)
 
-        If Not Len(strFileExtension = 3) Then
+        If Not Len(strFileExtension) = 3 Then
             strFileExtension = Right(TruncateFileExtension, 3)
         End If
 
@@ -903,9 +904,11 @@ L0:
             End If
 
             If UCase(strAmPm) = "PM" Then
-                ' A PM hour has 12 added, so "4" PM becomes "16". AM and 24-hour hours are only
-                ' padded.
-                strHour = Pad0(CStr(CShort(arrTime(0)) + 12), 2)
+                ' A PM hour below 12 has 12 added, so "4" PM becomes "16" and "12" PM stays "12".
+                ' "12" AM becomes "00". Other AM and 24-hour hours are only padded.
+                strHour = Pad0(CStr(CShort(arrTime(0)) Mod 12 + 12), 2)
+            ElseIf UCase(strAmPm) = "AM" Then
+                strHour = Pad0(CStr(CShort(arrTime(0)) Mod 12), 2)
             Else
                 strHour = Pad0(arrTime(0), 2)
             End If
@@ -1074,6 +1077,7 @@ L0:
         Catch ex As Exception
             ' Any exception returns an empty string instead of the default.
             GetRegistryValue = ""
+            If phkResult <> 0 Then RegCloseKey(phkResult)
         End Try
 
     End Function
@@ -1125,8 +1129,8 @@ L0:
         Dim newFileName As String
 
         '-- Local variables
-        SavePath = ""
-        newFileName = ""
+        SavePath = strRepositoryPath
+        newFileName = strFilename & strExtension
         SaveToRepository = ""
 
         '-- Check for existence of Save Path folder, create it if necessary
@@ -1167,21 +1171,18 @@ EH:
         Dim lngLoopCounter As Short
         Dim lngLoopCounter2 As Short
         Dim lngNameSpaceCount As Short
-        ' The list and counter are Static, so they persist across every call to this function,
-        ' recursive or not. Entries from earlier top-level calls stay in the list, and the
-        ' duplicate check below compares against them too.
+        ' The list and counter are Static, so they are shared by the recursive calls of one
+        ' top-level call. A top-level call starts a new list.
         Static objArrImports As New ArrayList()
         ' Holds the index of the import most recently handed to a recursive call. The loop below
-        ' resumes after it. It goes back to zero only when a call runs through every remaining
-        ' import.
+        ' resumes after it. It is zero outside a run, so every way out of a run sets it back.
         Static lngLoop As Short
         Dim strPath As String
         Dim strDupe As Short
         Dim lngFinalLoop As Short
         Dim strNamespaceName As String = ""
 
-        '-- Load the xml instance document
-        objDOM.Load(strSource)
+        If lngLoop = 0 Then objArrImports = New ArrayList()
 
         Try
             '-- Load the XML instance document
@@ -1194,6 +1195,7 @@ EH:
             '-- AKA The Validator returned the error:
             '-- Context: /messages/valid/operation_result/result_msg; Error: Element content is incomplete,
             '-- according to the DTD/Schema. Expected one of: (status_code, field).
+            lngLoop = 0
             MessageBox.Show("Imported schema is not a valid schema.", Application.ProductName)
             Exit Function
 
@@ -1211,7 +1213,8 @@ EH:
                 ' import without its own namespace reuses the previous import's value.
                 If objNode.Attributes.Item(lngLoopCounter).Name = "namespace" Then
                     '' Preserve namespace
-                    strNamespaceName = Mid(objNode.Attributes.Item(lngLoopCounter).InnerText, InStrRev(objNode.Attributes.Item(lngLoopCounter).InnerText, "Schema"))
+                    strNamespaceName = ""
+                    If InStrRev(objNode.Attributes.Item(lngLoopCounter).InnerText, "Schema") > 0 Then strNamespaceName = Mid(objNode.Attributes.Item(lngLoopCounter).InnerText, InStrRev(objNode.Attributes.Item(lngLoopCounter).InnerText, "Schema"))
                 End If
 
                 If objNode.Attributes.Item(lngLoopCounter).Name = "schemaLocation" Then
@@ -1258,6 +1261,7 @@ EH:
 
                 ' Status 8 means an imported schema file was not found under strDriveAndRoot. The
                 ' list collected so far is still returned.
+                lngLoop = 0
                 ErrorStatus = 8
                 ErrorMessage = objArrImports(lngLoopCounter - 1) & Environment.NewLine & "Namespaces cannot be returned because the schemas for the instance document are not available."
                 ImportSchemas = objArrImports

@@ -47,8 +47,8 @@ Public Class cLog
     Private Const MAILTO As String = "help@support.example"
 
     'API declarations for the ShellExecute and FindWindow functions.
-    Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Long, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Long) As Long
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Long
+    Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As IntPtr, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As IntPtr
+    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
 
     ''' <summary>
     ''' Strips the closing tag, appends the close record and writes the tag back. LogClosed is set
@@ -239,13 +239,15 @@ Public Class cLog
         ShellExecute(0, "Open", stCommand, "", "", 1)
 
         'Wait for the send window to show.
-        Do While lngRet = 0
+        Dim dtGiveUp As Date = Date.Now.AddSeconds(30)
+        Do While lngRet = 0 And Date.Now < dtGiveUp
             ' Give windows a chance to process.
             Application.DoEvents()
-            ' Pumps messages and polls until a window titled with the mail subject exists. There
-            ' is no time limit.
-            lngRet = FindWindow("", "Logfile generated from <" & Application.ProductName & Application.ProductVersion & ">")
+            ' Pumps messages and polls, for 30 seconds at most, until a window of any class
+            ' titled with the mail subject exists.
+            lngRet = FindWindow(Nothing, "Logfile generated from <" & Application.ProductName & Application.ProductVersion & ">")
         Loop
+        If lngRet = 0 Then Exit Sub
         'Automate the send.
         '... % = alt.
         SendKeys.Send("%ia" & strMailLatestLogFilePath & "{TAB}{TAB}{ENTER}")
@@ -260,11 +262,11 @@ Public Class cLog
         MailSent = True
         With Me
             If e.Error Is Nothing Then
-                MessageBox.Show(Me, "Document sent successfully", "Send Completed")
+                MessageBox.Show("Document sent successfully", "Send Completed")
                 Call WriteToLog("cLog", "SendCompletedCallback", "Document sent successfully")
             Else
                 Call WriteToLog("cLog", "SendCompletedCallback", e.Error.Message)
-                MessageBox.Show(Me, "Error while sending mail. Reason: " & e.Error.Message, "Mail Document")
+                MessageBox.Show("Error while sending mail. Reason: " & e.Error.Message, "Mail Document")
             End If
         End With
 
@@ -286,8 +288,8 @@ Public Class cLog
     End Sub
 
     ''' <summary>
-    ''' An empty path falls back to the application base directory. Any exception is swallowed, so a
-    ''' failure can leave the object partly set up.
+    ''' An empty path falls back to the application base directory. A failure to create the log
+    ''' folder or to save the recent list is thrown to the caller.
     ''' </summary>
     Public Sub New(ByVal strLogPath As String)
         'constructor
@@ -313,6 +315,7 @@ Public Class cLog
             End Try
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

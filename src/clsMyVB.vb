@@ -252,6 +252,7 @@ Public Class clsMyVB
                 myProcess.WaitForExit()
                 Shell = myProcess.ExitCode
             End If
+            myProcess.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message, Application.ProductName)
             Return 0

@@ -7,7 +7,7 @@ Module SendMail
     Private WithEvents Wizard As HTTPEmailWizard
     Private Log As cLog
     Private Answered As New Threading.ManualResetEvent(False)
-    Private MainThread As Threading.Thread = Threading.Thread.CurrentThread
+    Private Sending As Boolean
 
     Sub Main(ByVal args As String())
         If args.Length < 1 Then
@@ -28,6 +28,7 @@ Module SendMail
                 Case Else : CallByName(Wizard, name, CallType.Let, value)
             End Select
         Next
+        Sending = True
         Wizard.Send(url, user, password)
         If Wizard.Asyncronous Then Answered.WaitOne(Wizard.TimeOutWait + 5000)
         If Log IsNot Nothing Then Log.Dispose()
@@ -36,7 +37,8 @@ Module SendMail
     Private Sub Wizard_StatusChange(ByVal Number As Integer, ByVal Description As String) Handles Wizard.StatusChange
         Console.WriteLine("Status " & Number & ": " & Description)
         If Log IsNot Nothing Then Log.WriteToLog("SendMail", "StatusChange", "Status " & Number & ": " & Description)
-        ' In asynchronous mode the server's answer is the one status raised off the main thread.
-        If Threading.Thread.CurrentThread IsNot MainThread Then Answered.Set()
+        ' Once Send has begun, a status is the server's answer or the refusal of an empty value,
+        ' after which nothing is posted: either one ends the wait of asynchronous mode.
+        If Sending Then Answered.Set()
     End Sub
 End Module

@@ -59,10 +59,9 @@ Module MailServer
         context.Response.Close()
     End Sub
 
-    ''' <summary>The component stores each text field escaped, so its text is decoded once more here.</summary>
     Private Function Field(ByVal message As XmlElement, ByVal name As String) As String
         Dim node As XmlNode = message.SelectSingleNode(name)
-        Return If(node Is Nothing, "", WebUtility.HtmlDecode(node.InnerText))
+        Return If(node Is Nothing, "", node.InnerText)
     End Function
 
     Private Sub AddAddresses(ByVal list As MailAddressCollection, ByVal addresses As String)

@@ -44,7 +44,7 @@ Public Class HTTPEmailWizardTests
     End Function
 
     <Fact>
-    Public Sub ComposeStoresEscapedFieldsInOrder()
+    Public Sub ComposeStoresFieldsInOrderEscapedOnce()
         Wizard.From = "me@example.com"
         Wizard.ToEmail = "a@example.com"
         Wizard.CC = "c@example.com"
@@ -59,13 +59,14 @@ Public Class HTTPEmailWizardTests
         Assert.Equal("2", message.GetAttribute("Importance"))
         Assert.Equal("0", message.GetAttribute("BodyFormat"))
         Assert.Equal(HTTPEmailWizard.emailImportance.impHigh, Wizard.Importance)
-        Assert.Equal("Tom &amp; &quot;Jerry&quot;", message("Subject").InnerText)
-        Assert.Equal("&lt;b&gt;it&#39;s&lt;/b&gt;", Wizard.Body)
+        Assert.Equal("Tom & ""Jerry""", message("Subject").InnerText)
+        Assert.Equal("<b>it's</b>", Wizard.Body)
+        Assert.Contains("<Body>&lt;b&gt;it's&lt;/b&gt;</Body>", Wizard.DOM40.OuterXml)
         Assert.Equal("d@example.com", message("BCC").InnerText)
     End Sub
 
     <Fact>
-    Public Sub AttachAddsNamedBase64ElementsAndSkipsMissingFiles()
+    Public Sub AttachAddsNamedBase64ElementsAndReportsMissingFiles()
         File.WriteAllText(Path.Combine(Root, "a.txt"), "first")
         File.WriteAllBytes(Path.Combine(Root, "b.bin"), {0, 1, 255})
         Wizard.AttachFile(Root & "\a.txt")
@@ -77,6 +78,9 @@ Public Class HTTPEmailWizardTests
         Assert.Equal("Zmlyc3Q=", attachments(0).InnerText)
         Assert.Equal(Path.Combine(Root, "b.bin"), attachments(1).Attributes("FileName").Value)
         Assert.Equal("AAH/", attachments(1).InnerText)
+        Dim failure As Tuple(Of Integer, String) = Assert.Single(Events)
+        Assert.Equal(1, failure.Item1)
+        Assert.Contains("missing.txt", failure.Item2)
     End Sub
 
     <Fact>
@@ -84,6 +88,7 @@ Public Class HTTPEmailWizardTests
         StartServer()
         Compose()
         Wizard.CC = "c@example.com"
+        Wizard.Body = "Tom & <Jerry>"
         File.WriteAllText(Path.Combine(Root, "a.txt"), "first")
         File.WriteAllText(Path.Combine(Root, "b.txt"), "second")
         Wizard.AttachFile(Root & "\a.txt")
@@ -93,6 +98,7 @@ Public Class HTTPEmailWizardTests
         Dim eml As String = File.ReadAllText(Assert.Single(Directory.GetFiles(Outbox, "*.eml")))
         Assert.Contains("To: a@example.com, b@example.com", eml)
         Assert.Contains("Subject: Report", eml)
+        Assert.Contains("Tom & <Jerry>", eml)
         Assert.Contains("b.txt", eml)
         Assert.Contains("c2Vjb25k", eml)
     End Sub
