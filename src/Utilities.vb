@@ -31,8 +31,6 @@ Module Utilities
     Private Declare Function GetUserName Lib "advapi32.dll" Alias "GetUserNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
     Private Declare Function GetComputerName Lib "kernel32" Alias "GetComputerNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
 
-    Private objMyVB As New clsMyVB
-
     Enum DebugApp
         Notepad         '-- Default
         InternetExplorer
@@ -454,7 +452,6 @@ Module Utilities
 
     Public Function Pad0(ByRef strInput As String, ByRef intLength As Short)
 
-        Dim i As Short
         Dim strTemp As String
 
         strTemp = strInput
@@ -497,8 +494,6 @@ Module Utilities
     End Function
 
     Public Function AppPath() As String
-
-        Dim strPath As String
 
         ' Drops the first three characters, the drive root, so "C:\Apps\Tool" gives "Apps\Tool".
         ' This needs a path of at least three characters.
@@ -572,10 +567,7 @@ Module Utilities
     Public Function TruncateFileName(ByVal strPath As String) As String
 
         Dim strNewPath As String
-        Dim strDirectory As String
         Dim strFilename As String
-        Dim I As Short
-
 
         '-- Create proper slashes
         strPath = Replace(strPath, "/", "\")
@@ -915,8 +907,8 @@ L0:
 
             ' A date with no time leaves arrTime with one element, so this index throws and the
             ' function returns False.
-            strMinute = Pad0(CStr(arrTime(1)), 2)
-            strSecond = Pad0(CStr(arrTime(2)), 2)
+            strMinute = Pad0(arrTime(1), 2)
+            strSecond = Pad0(arrTime(2), 2)
 
             '-- Return values
             strFileNameSuffix = strYear & "_" & strMonth & "_" & strDay & "_" & strHour & "_" & strMinute & "_" & strSecond
@@ -931,22 +923,15 @@ L0:
 
     Public Function GetFileExtension(ByRef strFilename As String) As String
 
-        Dim strTemp As String
-        Dim strResult As String
-
         Try
 
-            strTemp = "GetFileExtension"
             ' Returns the text after the last dot, so "a.b.xml" gives "xml". With no dot, InStrRev
             ' returns 0 and the whole name comes back.
-            strResult = Mid(strFilename, InStrRev(strFilename, ".") + 1)
-            GetFileExtension = strResult
+            GetFileExtension = Mid(strFilename, InStrRev(strFilename, ".") + 1)
 
         Catch ex As Exception
 
             GetFileExtension = ""
-            strTemp = "<" & ex.Message & Environment.NewLine
-            strTemp = strTemp & "File name:" & strFilename & Environment.NewLine
 
         End Try
 
@@ -954,19 +939,15 @@ L0:
 
     Public Sub DeleteFileExtension(ByRef strFilename As String)
 
-        Dim strResult As String
         Dim intPosition As Short
 
         Try
-            strResult = "DeleteFileExtension"
             intPosition = CShort(InStrRev(strFilename, "."))
             ' With no dot the length is -1. Mid then throws, and the name is left unchanged.
             strFilename = Mid(strFilename, 1, intPosition - 1)
 
         Catch ex As Exception
 
-            strResult = "<" & ex.Message & Environment.NewLine
-            strResult = strResult & "File name:" & strFilename & Environment.NewLine
             Exit Sub
 
         End Try
@@ -1084,16 +1065,14 @@ L0:
 
     Private Function GetRelativePath(ByRef schemaFilePath As String) As String
         '-- Get the relative path for the expected content model .xsd file
-        Dim rtnPath As String = ""
-        Dim intSplash As Short
+        Dim intBackSlash As Short
         Dim k As Short
-        Dim n As Short
 
-        intSplash = CountCharactersInString(schemaFilePath, "\")
+        intBackSlash = CountCharactersInString(schemaFilePath, "\")
         GetRelativePath = ""
         ' Gives one "../" for each backslash beyond two. "C:\a\b\c.xsd" has three backslashes and
         ' gives "../". Fewer than three backslashes give an empty string.
-        For k = 1 To intSplash - 2
+        For k = 1 To intBackSlash - 2
             GetRelativePath = GetRelativePath & "../"
         Next
 
@@ -1165,12 +1144,10 @@ EH:
 
         '-- Variables
         Dim objDOM As New XmlDocument
-        Dim lngListLength As Short
         Dim objNodeList As XmlNodeList
         Dim objNode As XmlNode
         Dim lngLoopCounter As Short
         Dim lngLoopCounter2 As Short
-        Dim lngNameSpaceCount As Short
         ' The list and counter are Static, so they are shared by the recursive calls of one
         ' top-level call. A top-level call starts a new list.
         Static objArrImports As New ArrayList()
