@@ -28,8 +28,7 @@ Public Class cLog
     Private TS As IO.TextWriter
     Private strFileName As String
     Private strWrite As String
-    Private strpath As String
-    Private mvarImportance As Integer   'local copy
+    Private mvarLogLevel As Integer   'local copy
     Private mvarLogFrequency As FileFrequency
     Private mstrPath As String
     Private mstrRecentFilesPath As String
@@ -85,10 +84,10 @@ Public Class cLog
 
     Public Property LogLevel() As Integer
         Get
-            Return mvarImportance
+            Return mvarLogLevel
         End Get
         Set(ByVal Value As Integer)
-            mvarImportance = Value
+            mvarLogLevel = Value
         End Set
     End Property
 
@@ -236,7 +235,7 @@ Public Class cLog
         stCommand = stCommand & "&Body=" & stBodyLines
         stCommand = stCommand & "&Attach=""" & strMailLatestLogFilePath & """"
         'Launch the email app.
-        ShellExecute(0, "Open", stCommand, "", "", 1)
+        ShellExecute(IntPtr.Zero, "Open", stCommand, "", "", 1)
 
         'Wait for the send window to show.
         Dim dtGiveUp As Date = Date.Now.AddSeconds(30)
@@ -260,15 +259,13 @@ Public Class cLog
     ''' </summary>
     Private Sub SendCompletedCallback(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         MailSent = True
-        With Me
-            If e.Error Is Nothing Then
-                MessageBox.Show("Document sent successfully", "Send Completed")
-                Call WriteToLog("cLog", "SendCompletedCallback", "Document sent successfully")
-            Else
-                Call WriteToLog("cLog", "SendCompletedCallback", e.Error.Message)
-                MessageBox.Show("Error while sending mail. Reason: " & e.Error.Message, "Mail Document")
-            End If
-        End With
+        If e.Error Is Nothing Then
+            MessageBox.Show("Document sent successfully", "Send Completed")
+            Call WriteToLog("cLog", "SendCompletedCallback", "Document sent successfully")
+        Else
+            Call WriteToLog("cLog", "SendCompletedCallback", e.Error.Message)
+            MessageBox.Show("Error while sending mail. Reason: " & e.Error.Message, "Mail Document")
+        End If
 
     End Sub
     ''' <summary>
@@ -295,7 +292,7 @@ Public Class cLog
         'constructor
         Try
             ' Initialize
-            mvarImportance = 1
+            mvarLogLevel = 1
             If strLogPath = "" Then strLogPath = System.AppDomain.CurrentDomain.BaseDirectory
 
             ' In a .NET date format "\\" yields a literal backslash, giving nested year, month and
