@@ -335,7 +335,7 @@ Public Class HTTPEmailWizard
                 ' over the document and leave the properties on detached nodes.
                 ResponseFromURL(URL, (EmailMessageDOM.InnerXml), username, password)
             Else
-                ResponseFromURLUseXmlHttp(URL, (EmailMessageDOM.InnerXml), username, password)
+                ResponseFromURLInBackground(URL, (EmailMessageDOM.InnerXml), username, password)
             End If
 
 
@@ -603,7 +603,7 @@ Public Class HTTPEmailWizard
     End Sub
 
     ''' <summary>Makes ResponseFromURL's post in the background: Send returns at once, and StatusChange is raised when the answer comes.</summary>
-    Private Sub ResponseFromURLUseXmlHttp(ByRef URL As String, Optional ByRef strBody As String = "", Optional ByRef username As String = "", Optional ByRef password As String = "", Optional ByRef RequestMethod As String = "POST")
+    Private Sub ResponseFromURLInBackground(ByRef URL As String, Optional ByRef strBody As String = "", Optional ByRef username As String = "", Optional ByRef password As String = "", Optional ByRef RequestMethod As String = "POST")
 
         Try
             Dim strURL As String = URL, strRequest As String = strBody, strUserName As String = username, strPassword As String = password, strMethod As String = RequestMethod
